@@ -238,7 +238,7 @@ Public Class MainGUI
         ' The form is hidden only when neither file exists and AdminEnabled is False. Relative
         ' paths resolve against the current directory. The startup shortcut sets that to the
         ' executable's folder. Form.Opacity treats values above 1 as fully opaque.
-        If System.IO.File.Exists("IsAdmin.install") = False And File.Exists("cyvofen.sidebar.manifest") = False Then
+        If System.IO.File.Exists("isadmin.install") = False And File.Exists("cyvofen.sidebar.manifest") = False Then
             If CBool(mySettings.GetSetting("AdminEnabled")) = False Then
                 Me.Opacity = 0
             Else

@@ -56,6 +56,25 @@ Public MustInherit Class TestFolder
         Return Function() text
     End Function
 
+    ''' <summary>
+    ''' Shows the sidebar as Startup.GUIThread does, runs Action on it once it is open, then closes it.
+    ''' </summary>
+    Protected Shared Sub RunSidebar(ByVal Action As Action(Of MainGUI))
+        WhenOpen(Function(f) TypeOf f Is MainGUI, Sub(f)
+                                                       Action(CType(f, MainGUI))
+                                                       f.Close()
+                                                   End Sub)
+        Dim gui As New MainGUI
+        gui.ShowDialog()
+    End Sub
+
+    ''' <summary>
+    ''' Calls a control's protected On... method, as a mouse click does.
+    ''' </summary>
+    Protected Shared Sub Raise(ByVal Target As Control, ByVal Method As String, ByVal e As EventArgs)
+        GetType(Control).GetMethod(Method, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Target, New Object() {e})
+    End Sub
+
     Protected Shared Function LoadSettings() As Settings
         Dim s As New Settings
         s.LoadSettings()
