@@ -72,14 +72,14 @@ Public Class CustomDockDialog
         m_MainGUI.Settings.SaveSetting("AdminEnabled", m_Properties.Enabled)
         m_MainGUI.Settings.SaveSetting("AdminLaunchOnStartup", m_Properties.LaunchOnStartup)
 
-        m_MainGUI.Settings.Position = m_Properties.DockingPosition
-
         If Not Startup.IsAdmin And ckDisableAutoUpdates.Checked = True Then
             m_MainGUI.Settings.SaveSetting("DisableUpdates", True)
             ' Once saved, the box stays checked and disabled, so the choice cannot be undone from
             ' this dialog.
             ckDisableAutoUpdates.Enabled = False
         End If
+
+        m_MainGUI.Settings.Position = m_Properties.DockingPosition
 
         ' For any docking other than Custom, the main window's position replaces the saved custom
         ' coordinates.
@@ -132,10 +132,10 @@ Public Class CustomDockDialog
             Manifest.Tables.Item("Files").Columns.Add(New DataColumn("InstallPath", GetType(String)))
 
             If Dialog.ckDeployApplication.Checked = True Then
-                Manifest.Tables.Item("Files").Rows.Add(New Object() {"CyvoFen.Sidebar.exe", "./"})
+                Manifest.Tables.Item("Files").Rows.Add(New Object() {"cyvofen.sidebar.exe", "./"})
                 ' The folder text is joined directly to the file name, so it must end with a path
                 ' separator.
-                System.IO.File.Copy("./cyvofen.sidebar.exe", Dialog.txtFolderName.Text & "CyvoFen.Sidebar.exe", True)
+                System.IO.File.Copy("./cyvofen.sidebar.exe", Dialog.txtFolderName.Text & "cyvofen.sidebar.exe", True)
             End If
 
             If Dialog.ckDeploySettings.Checked = True Then
@@ -146,9 +146,9 @@ Public Class CustomDockDialog
             End If
 
             If System.IO.File.Exists("cyvofen.sidebar.manifest") = False Then
-                Manifest.WriteXml("CyvoFen.Sidebar.manifest")
+                Manifest.WriteXml("cyvofen.sidebar.manifest")
             End If
-            Manifest.WriteXml(Dialog.txtFolderName.Text & "CyvoFen.Sidebar.manifest")
+            Manifest.WriteXml(Dialog.txtFolderName.Text & "cyvofen.sidebar.manifest")
 
             MsgBox("Version " & GetManifestVersion() & " files successfully deployed to " & Dialog.txtFolderName.Text, MsgBoxStyle.Information, "Deployment successful")
         End If

@@ -10,7 +10,7 @@ Imports System.Net
 ''' </summary>
 Friend Module Startup
 	Private m_MainGui As MainGUI
-	Private m_UpdateManifest As String = "CyvoFen.Sidebar.manifest"
+	Private m_UpdateManifest As String = "cyvofen.sidebar.manifest"
 
 	<STAThread()>
 	Public Sub Main()
@@ -78,7 +78,7 @@ Friend Module Startup
 	End Property
 
 	Private Function CheckForUpdate() As Boolean
-		Dim startdir As String = System.Environment.CommandLine.Replace("cyvofen.sidebar.dat", "").Replace(Application.ExecutablePath, "").Trim.Replace("""", "")
+		Dim startdir As String = System.Environment.CommandLine.Replace(Application.ExecutablePath, "").Replace("cyvofen.sidebar.dat", "").Trim.Replace("""", "")
 		Dim utils As New UpdateUtil(m_UpdateManifest, startdir)
 		Dim webclient As New System.Net.WebClient
 
@@ -139,6 +139,7 @@ Friend Module Startup
 					downloadUrl = URL
 					m_Settings.Clear()
 					m_Settings.ReadXml(downloadUrl & "update.aspx?filename=" & "cyvofen.sidebar.manifest" & "&hash=" & System.DateTime.Now.Millisecond & System.DateTime.Now.Minute)
+					m_Settings.WriteXml(FileName)
 				Else
 					m_UpdateAvailable = False
 				End If

@@ -252,9 +252,8 @@ Public Class MainGUI
         ' Every position change rewrites or removes the startup shortcut to match the setting.
         UpdateStartup(mySettings.GetSetting("AdminLaunchOnStartup"))
         If mySettings.GetSetting("DisableUpdates") = True Then
-            ' File.Delete does not fail when the file is absent. On a case-insensitive file system
-            ' this is the same file tested above.
-            File.Delete("CyvoFen.Sidebar.manifest")
+            ' File.Delete does not fail when the file is absent. This is the same file tested above.
+            File.Delete("cyvofen.sidebar.manifest")
         End If
     End Sub
 

@@ -50,18 +50,6 @@ Public Class SidebarTests
             New Point(5, 5).ToString & " 0"}, seen)
     End Sub
 
-    ''' <summary>
-    ''' Opens Custom... from the sidebar's menu, runs Action on the dialog, then clicks OK.
-    ''' </summary>
-    Private Shared Sub RunCustomDialog(ByVal gui As MainGUI, ByVal Action As Action(Of CustomDockDialog, SetupProperties))
-        WhenOpen(Function(f) TypeOf f Is CustomDockDialog, Sub(f)
-                                                                Dim dialog As CustomDockDialog = CType(f, CustomDockDialog)
-                                                                Action(dialog, CType(dialog.PropertyGrid1.SelectedObject, SetupProperties))
-                                                                dialog.OK_Button.PerformClick()
-                                                            End Sub)
-        gui.mnuCustom.PerformClick()
-    End Sub
-
     <Fact>
     Public Sub CustomDialogOffersCurrentValuesAndSavesThemClamped()
         File.WriteAllText("isadmin.install", "")

@@ -18,6 +18,9 @@ Public MustInherit Class TestFolder
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
+        For Each group As Process In m_Groups
+            Process.Start("kill", "-KILL -- -" & group.Id).WaitForExit()
+        Next
         Environment.CurrentDirectory = m_OldFolder
         Directory.Delete(Folder, True)
     End Sub
@@ -73,6 +76,88 @@ Public MustInherit Class TestFolder
     ''' </summary>
     Protected Shared Sub Raise(ByVal Target As Control, ByVal Method As String, ByVal e As EventArgs)
         GetType(Control).GetMethod(Method, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Target, New Object() {e})
+    End Sub
+
+    ''' <summary>
+    ''' Opens Custom... from the sidebar's menu, runs Action on the dialog, then clicks OK.
+    ''' </summary>
+    Protected Shared Sub RunCustomDialog(ByVal gui As MainGUI, ByVal Action As Action(Of CustomDockDialog, SetupProperties))
+        WhenOpen(Function(f) TypeOf f Is CustomDockDialog, Sub(f)
+                                                                Dim dialog As CustomDockDialog = CType(f, CustomDockDialog)
+                                                                Action(dialog, CType(dialog.PropertyGrid1.SelectedObject, SetupProperties))
+                                                                dialog.OK_Button.PerformClick()
+                                                            End Sub)
+        gui.mnuCustom.PerformClick()
+    End Sub
+
+    Protected Shared ReadOnly BuildFolder As String = AppDomain.CurrentDomain.BaseDirectory.TrimEnd("/"c) & "/"
+    Private ReadOnly m_Groups As New List(Of Process)
+
+    ''' <summary>
+    ''' Copies the built program into Target, as a copy of it is installed.
+    ''' </summary>
+    Protected Shared Sub CopyProgram(ByVal Target As String)
+        Directory.CreateDirectory(Target)
+        For Each name As String In New String() {"cyvofen.sidebar.exe", "cyvofen.sidebar.exe.config", "System.Resources.Extensions.dll",
+                                                 "System.Memory.dll", "System.Buffers.dll", "System.Numerics.Vectors.dll", "System.Runtime.CompilerServices.Unsafe.dll"}
+            File.Copy(BuildFolder & name, Target & name, True)
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' Starts Arguments with mono, as a user does, in a process group of its own that Dispose ends.
+    ''' </summary>
+    Protected Function StartGroup(ByVal WorkingFolder As String, ByVal Arguments As String, Optional ByVal Output As List(Of String) = Nothing) As Process
+        Dim info As New ProcessStartInfo("setsid", "mono " & Arguments) With {.WorkingDirectory = WorkingFolder, .UseShellExecute = False, .RedirectStandardOutput = Output IsNot Nothing}
+        info.EnvironmentVariables("MONO_IOMAP") = "all"
+        Dim started As Process = Process.Start(info)
+        m_Groups.Add(started)
+        If Output IsNot Nothing Then
+            AddHandler started.OutputDataReceived, Sub(sender, e)
+                                                       SyncLock Output
+                                                           If e.Data IsNot Nothing Then Output.Add(e.Data)
+                                                       End SyncLock
+                                                   End Sub
+            started.BeginOutputReadLine()
+        End If
+        Return started
+    End Function
+
+    ''' <summary>
+    ''' Starts the update server stand-in on a free port to serve Served; Requests gathers the lines it
+    ''' prints. Returns its URL.
+    ''' </summary>
+    Protected Function StartServer(ByVal Served As String, ByVal Requests As List(Of String)) As String
+        Directory.CreateDirectory(Served)
+        Dim probe As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        probe.Start()
+        Dim port As Integer = CType(probe.LocalEndpoint, Net.IPEndPoint).Port
+        probe.Stop()
+        StartGroup(Served, BuildFolder & "UpdateServer.exe " & port & " " & Served, Requests)
+        Assert.True(WaitUntil(Function() Requests.Count > 0))
+        Return "http://127.0.0.1:" & port & "/"
+    End Function
+
+    Protected Shared Function WaitUntil(ByVal Condition As Func(Of Boolean)) As Boolean
+        Dim deadline As Date = Date.Now.AddSeconds(60)
+        Do Until Condition()
+            If Date.Now > deadline Then Return False
+            Threading.Thread.Sleep(200)
+        Loop
+        Return True
+    End Function
+
+    ''' <summary>
+    ''' Writes an update manifest as Deploy does; each of Files is an install path and a name, such as
+    ''' "./settings.cfg".
+    ''' </summary>
+    Protected Shared Sub WriteManifest(ByVal FileName As String, ByVal Version As String, ByVal Url As String, ByVal ParamArray Files() As String)
+        Dim xml As String = "<UpdateManifest><versions><version>" & Version & "</version></versions><DownloadLocations><Download0>" & Url & "</Download0></DownloadLocations>"
+        For Each f As String In Files
+            Dim cut As Integer = f.LastIndexOf("/"c) + 1
+            xml &= "<Files><Name>" & f.Substring(cut) & "</Name><InstallPath>" & f.Substring(0, cut) & "</InstallPath></Files>"
+        Next
+        File.WriteAllText(FileName, xml & "</UpdateManifest>")
     End Sub
 
     Protected Shared Function LoadSettings() As Settings
