@@ -178,7 +178,7 @@ Public Class CustomDockDialog
 
     Private Function GetUpdateLocation(Optional ByVal NewLocation As String = "") As String
         Dim Xml As New Xml.XmlDocument
-        GetUpdateLocation = ""
+        GetUpdateLocation = NewLocation
 
         Try
             Xml.Load("./cyvofen.sidebar.manifest")

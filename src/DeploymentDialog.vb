@@ -12,8 +12,8 @@ Public Class DeploymentDialog
     End Sub
 
     ''' <summary>
-    ''' Callers read this after the dialog returns, since Hide keeps the form and its text boxes
-    ''' alive.
+    ''' Callers read this after the dialog returns: a form shown as a dialog is not disposed when it
+    ''' closes, so its text boxes stay alive.
     ''' </summary>
     Public OK As Boolean = False
 
@@ -33,7 +33,7 @@ Public Class DeploymentDialog
         End If
 
         OK = True
-        Me.Hide()
+        Me.Close()
     End Sub
 
     Private Sub Cancel_Button_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Cancel_Button.Click

@@ -20,6 +20,12 @@ Public MustInherit Class TestFolder
     Public Sub Dispose() Implements IDisposable.Dispose
         For Each group As Process In m_Groups
             Process.Start("kill", "-KILL -- -" & group.Id).WaitForExit()
+            ' Gone before the next test lists the running processes.
+            WaitUntil(Function()
+                          Dim search As Process = Process.Start("pgrep", "-g " & group.Id)
+                          search.WaitForExit()
+                          Return search.ExitCode = 1
+                      End Function)
         Next
         Environment.CurrentDirectory = m_OldFolder
         Directory.Delete(Folder, True)
@@ -64,8 +70,11 @@ Public MustInherit Class TestFolder
     ''' </summary>
     Protected Shared Sub RunSidebar(ByVal Action As Action(Of MainGUI))
         WhenOpen(Function(f) TypeOf f Is MainGUI, Sub(f)
-                                                       Action(CType(f, MainGUI))
-                                                       f.Close()
+                                                       Try
+                                                           Action(CType(f, MainGUI))
+                                                       Finally
+                                                           f.Close()
+                                                       End Try
                                                    End Sub)
         Dim gui As New MainGUI
         gui.ShowDialog()
