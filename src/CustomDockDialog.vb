@@ -152,6 +152,7 @@ Public Class CustomDockDialog
 
             MsgBox("Version " & GetManifestVersion() & " files successfully deployed to " & Dialog.txtFolderName.Text, MsgBoxStyle.Information, "Deployment successful")
         End If
+        Dialog.Dispose()
     End Sub
 
     Private Function GetManifestVersion(Optional ByVal UpdateVersion As Boolean = False) As String

@@ -156,7 +156,7 @@ Friend Module Startup
 
 		Public ReadOnly Property FileList() As UpdateFile()
 			Get
-				Dim files() As UpdateFile = Nothing
+				Dim files() As UpdateFile = New UpdateFile() {}
 				If m_UpdateAvailable AndAlso m_Settings.Tables.Contains("Files") AndAlso m_Settings.Tables("Files").Rows.Count > 0 Then
 					ReDim files(m_Settings.Tables("Files").Rows.Count - 1)
 

@@ -19,6 +19,7 @@ Public Class MainGUI
 
     Private CurPrograms As New ArrayList
     Private CurProgram As Integer = -1
+    Private ButtonImage As Image
     Private Structure SwitchableApplication
         Dim ApplicationName As String
         Dim ApplicationID As Integer
@@ -70,9 +71,9 @@ Public Class MainGUI
         End If
         ' An empty path means the form icon is used.
         If mySettings.GetSetting("CustomImage") = "" Then
-            btStartMenu.BackgroundImage = Me.Icon.ToBitmap
+            ButtonImage = Me.Icon.ToBitmap
         Else
-            btStartMenu.BackgroundImage = Image.FromFile(mySettings.GetSetting("CustomImage"))
+            ButtonImage = Image.FromFile(mySettings.GetSetting("CustomImage"))
         End If
 
         Me.Width = 48
@@ -140,7 +141,7 @@ Public Class MainGUI
                 Case Settings.WindowPosition.BottomRight
                     menu.Show(New Point(Me.Left - menu.Width, Me.Top + Me.Height - menu.Height))
                 Case Settings.WindowPosition.Custom
-                    menu.Show(New Point(0, 0))
+                    menu.Show(New Point(Me.Width + Me.Left, Me.Top))
             End Select
         End If
 
@@ -248,7 +249,8 @@ Public Class MainGUI
             Me.Opacity = 100
         End If
 
-        RedrawImage(PictureBox1.Image)
+        ' Load chooses the image after its first position change, which has none to draw yet.
+        If ButtonImage IsNot Nothing Then RedrawImage(ButtonImage)
         ' Every position change rewrites or removes the startup shortcut to match the setting.
         UpdateStartup(mySettings.GetSetting("AdminLaunchOnStartup"))
         If mySettings.GetSetting("DisableUpdates") = True Then
@@ -288,9 +290,13 @@ Public Class MainGUI
         Dim g As System.Drawing.Graphics
         ' The bitmap matches the button's current size, and the button fills the form. A 48x48
         ' button gets the image at (4,4), sized 41x41.
-        b = New Bitmap(Me.btStartMenu.Width, Me.btStartMenu.Height, Me.btStartMenu.CreateGraphics)
+        Dim buttonGraphics As Graphics = Me.btStartMenu.CreateGraphics
+        b = New Bitmap(Me.btStartMenu.Width, Me.btStartMenu.Height, buttonGraphics)
+        buttonGraphics.Dispose()
         g = Graphics.FromImage(b)
         g.DrawImage(InputImage, 4, 4, b.Width - 7, b.Height - 7)
+        g.Dispose()
+        If btStartMenu.BackgroundImage IsNot Nothing Then btStartMenu.BackgroundImage.Dispose()
         btStartMenu.BackgroundImage = b
     End Sub
 
@@ -319,6 +325,7 @@ Public Class MainGUI
             End If
             CurPrograms.Add(winpricess)
 Skip:
+            prog.Dispose()
         Next
     End Sub
     Private Function StripIE(ByVal prog As SwitchableApplication) As SwitchableApplication

@@ -176,11 +176,12 @@ Public Class MenuForm
     Public Sub UpdateLayout()
 
         ' With no items the form is only made transparent, because the steps below read item 1 and
-        ' the last control.
+        ' the last control. With items it is made opaque again.
         If Me.m_ItemData.Count = 0 Then
             Me.Opacity = 0
             Exit Sub
         End If
+        Me.Opacity = 1
 
         Me.Height = 0
         Me.Width = 0

@@ -46,6 +46,7 @@ Public Class WindowsAPI
             ' top-most never changes its state.
             ShowWindow(WindowHandle, WindowState.Restore)
         End If
+        SetWindowPos(WindowHandle, Zval, 0, 0, 0, 0, SWP_NOMOVE Or SWP_NOSIZE)
 
         ' This runs in both cases, so the window is brought forward even when TopMost is
         ' False.
@@ -63,7 +64,7 @@ Public Class WindowsAPI
         Dim targetWindowHandle As IntPtr = IntPtr.Zero
         Dim parent As IntPtr = IntPtr.Zero
         Dim childAfter As IntPtr = IntPtr.Zero
-        Dim windowName As String = String.Empty
+        Dim windowName As String = Nothing
         ' A zero parent searches top-level windows and a zero childAfter starts at the first
         ' one, so the first match wins. The result is IntPtr.Zero when nothing matches.
         targetWindowHandle = FindWindowEx(parent, childAfter, className, windowName)
@@ -92,7 +93,7 @@ Public Class WindowsAPI
         If windowTitle.Length = 0 Then
             ' windowTitle must not be Nothing, because its Length is read before either search
             ' runs.
-            targetWindowHandle = FindWindowEx(IntPtr.Zero, IntPtr.Zero, s.ToString(), "")
+            targetWindowHandle = FindWindowEx(IntPtr.Zero, IntPtr.Zero, s.ToString(), Nothing)
         Else
             targetWindowHandle = FindWindowEx(IntPtr.Zero, IntPtr.Zero, s.ToString(), windowTitle)
         End If
@@ -165,9 +166,13 @@ Public Class WindowsAPI
         Private Shared Function DeleteDC(ByVal hDC As IntPtr) As Boolean
         End Function
 
-        '---Used to delete the icon handle returned from GetIconInfo
+        '---Used to delete icon handles
         <DllImport("user32", EntryPoint:="DestroyIcon", CharSet:=CharSet.Auto)> _
         Private Shared Function DestroyIcon(ByVal hIcon As IntPtr) As IntPtr
+        End Function
+        '---Used to delete the bitmaps returned from GetIconInfo
+        <DllImport("Gdi32", EntryPoint:="DeleteObject", CharSet:=CharSet.Auto)> _
+        Private Shared Function DeleteObject(ByVal hObject As IntPtr) As Boolean
         End Function
 
 
@@ -249,7 +254,11 @@ Public Class WindowsAPI
             ' Index counts from 0, and with a count of 1 at most one icon of each size is
             ' fetched.
             ExtractIconEx(FileName, Index, hiconLarge, hiconSmall, 1)
-            Return Icon.FromHandle(hiconLarge)
+            DestroyIcon(hiconSmall)
+            ' The returned Icon owns a copy, so the extracted handle is destroyed here.
+            Dim extracted As Icon = CType(Icon.FromHandle(hiconLarge).Clone(), Icon)
+            DestroyIcon(hiconLarge)
+            Return extracted
         End Function
 
 
@@ -266,7 +275,10 @@ Public Class WindowsAPI
             Dim hiconSmall As IntPtr
 
             ExtractIconEx(FileName, Index, hiconLarge, hiconSmall, 1)
-            Return Icon.FromHandle(hiconSmall)
+            DestroyIcon(hiconLarge)
+            Dim extracted As Icon = CType(Icon.FromHandle(hiconSmall).Clone(), Icon)
+            DestroyIcon(hiconSmall)
+            Return extracted
         End Function
 
         '-------------------------------------------------------------------------------------------------------
@@ -331,7 +343,8 @@ Public Class WindowsAPI
                 bmNew = Bitmap.FromHicon(hIcon)
             End If
             '---release the handles to correct a GDI and memory leak
-            DestroyIcon(hBitmap)
+            DeleteObject(hBitmap)
+            DeleteObject(ii.hbmMask)
             ' hIcon is destroyed here, so the caller's handle is no longer valid once this
             ' returns. Pass only a handle the caller no longer needs.
             DestroyIcon(hIcon)

@@ -19,6 +19,18 @@ Public Class MenuFormTests
     End Sub
 
     <Fact>
+    Public Sub MenuLaidOutEmptyIsShownAgainOnceItHasEntries()
+        Dim menu As MenuForm = NewMenu()
+        menu.UpdateLayout()
+        Dim empty As Double = menu.Opacity
+        menu.Add(New MenuForm.ItemData("a", Nothing, "k0", Nothing))
+        menu.Show(New Point(0, 0))
+
+        Assert.Equal(New Double() {0, 1}, New Double() {empty, menu.Opacity})
+        menu.Close()
+    End Sub
+
+    <Fact>
     Public Sub ClickHidesMenuAndRaisesEntryKeyButNotForSeparatorOrDisabledEntry()
         Dim menu As MenuForm = NewMenu("a", "-", "b")
         Dim keys As New List(Of String)

@@ -130,6 +130,23 @@ Public Class SidebarTests
     End Sub
 
     <Fact>
+    Public Sub CustomImageStaysOnTheButtonAfterADockChange()
+        Using red As New Bitmap(48, 48)
+            Graphics.FromImage(red).Clear(Color.Red)
+            red.Save("red.png", Imaging.ImageFormat.Png)
+        End Using
+        RunSidebar(Sub(gui) gui.Settings.SaveSetting("CustomImage", Folder & "red.png"))
+        Dim seen As New List(Of Color)
+        RunSidebar(Sub(gui)
+                       seen.Add(CType(gui.btStartMenu.BackgroundImage, Bitmap).GetPixel(24, 24))
+                       gui.mnuDockBottomRight.PerformClick()
+                       seen.Add(CType(gui.btStartMenu.BackgroundImage, Bitmap).GetPixel(24, 24))
+                   End Sub)
+
+        Assert.Equal(New Integer() {Color.Red.ToArgb, Color.Red.ToArgb}, seen.Select(Function(c) c.ToArgb).ToArray)
+    End Sub
+
+    <Fact>
     Public Sub ExitClosesTheSidebar()
         Dim gui As MainGUI = Nothing
         RunSidebar(Sub(g)

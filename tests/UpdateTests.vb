@@ -51,6 +51,19 @@ Public Class UpdateTests
     End Sub
 
     <Fact>
+    Public Sub UpdateListingNoFilesStoresTheNewVersionAndOpensTheSidebar()
+        Dim url As String = StartServer(Served, Requests)
+        CopyProgram(App)
+        WriteManifest(App & "cyvofen.sidebar.manifest", "1.0", url)
+        WriteManifest(Served & "cyvofen.sidebar.manifest", "1.1", url)
+
+        StartGroup(App, "cyvofen.sidebar.exe")
+
+        Assert.True(WaitUntil(Function() File.Exists(App & "settings.cfg")))
+        Assert.Contains("<version>1.1</version>", File.ReadAllText(App & "cyvofen.sidebar.manifest"))
+    End Sub
+
+    <Fact>
     Public Sub DisablingAutoUpdatesIsConfirmedLockedAndEndsTheUpdateChecks()
         Dim url As String = StartServer(Served, Requests)
         WriteManifest("cyvofen.sidebar.manifest", "1.0", url)
