@@ -166,30 +166,30 @@ Public Class MainGUI
         End If
     End Sub
 
-    Private Sub ExitToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuExit.Click
+    Private Sub mnuExit_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuExit.Click
         Me.Close()
     End Sub
 
 #End Region
 
 
-    Private Sub TopToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuDockTopLeft.Click
+    Private Sub mnuDockTopLeft_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuDockTopLeft.Click
         mySettings.Position = Settings.WindowPosition.TopLeft
     End Sub
 
-    Private Sub LeftToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuDockTopRight.Click
+    Private Sub mnuDockTopRight_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuDockTopRight.Click
         mySettings.Position = Settings.WindowPosition.TopRight
     End Sub
 
-    Private Sub RightToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuDockBottomLeft.Click
+    Private Sub mnuDockBottomLeft_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuDockBottomLeft.Click
         mySettings.Position = Settings.WindowPosition.BottomLeft
     End Sub
 
-    Private Sub BottomToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuDockBottomRight.Click
+    Private Sub mnuDockBottomRight_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuDockBottomRight.Click
         mySettings.Position = Settings.WindowPosition.BottomRight
     End Sub
 
-    Private Sub CustomToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuCustom.Click
+    Private Sub mnuCustom_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuCustom.Click
         Dim Currently As SetupProperties = New SetupProperties
         Currently.DockingPosition = mySettings.Position
         Currently.Location = Me.Location
