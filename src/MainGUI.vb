@@ -115,7 +115,7 @@ Public Class MainGUI
                 ' Each entry's key is its index in CurPrograms. MenuItem_Click turns the key back
                 ' into an Integer. The list is rebuilt on every click, so an index only refers to
                 ' the list built by this click.
-                menu.Add(New MenuForm.ItemData(CurPrograms(k).ApplicationName, CurPrograms(k).ApplicatioNIcon, CStr(k), Nothing))
+                menu.Add(New MenuForm.ItemData(CurPrograms(k).ApplicationName, CurPrograms(k).ApplicationIcon, CStr(k), Nothing))
             Next
             AddHandler menu.ItemClicked, AddressOf MenuItem_Click
             ' The separator and "Logo" entries come after the program entries, so keys 0 to
@@ -126,8 +126,6 @@ Public Class MainGUI
             i.Item.Enabled = False
             ' This runs before menu.Width and menu.Height are read to place the menu below.
             menu.UpdateLayout()
-            Dim Intpadding As Integer
-            Intpadding = mySettings.GetSetting("CustomPadding")
             ' The menu opens beside the button, away from the screen edge. Right corners shift it
             ' left by its own width. Bottom corners align the bottom edges: Top + Height -
             ' menu.Height.
@@ -307,23 +305,23 @@ Public Class MainGUI
             If prog.MainWindowTitle = "" Then
                 GoTo Skip
             End If
-            Dim winpricess As SwitchableApplication = Nothing
-            winpricess.ApplicationName = prog.MainWindowTitle
-            winpricess.ApplicationHandle = prog.MainWindowHandle
+            Dim winProcess As SwitchableApplication = Nothing
+            winProcess.ApplicationName = prog.MainWindowTitle
+            winProcess.ApplicationHandle = prog.MainWindowHandle
             Try
                 ' If reading the main module or extracting the icon throws, the form icon is used
                 ' instead.
-                winpricess.ApplicationIcon = WindowsAPI.IconExtraction.ExtractLargeIcon(prog.MainModule.FileName, 0).ToBitmap()
+                winProcess.ApplicationIcon = WindowsAPI.IconExtraction.ExtractLargeIcon(prog.MainModule.FileName, 0).ToBitmap()
             Catch ex As Exception
-                winpricess.ApplicationIcon = Me.Icon.ToBitmap
+                winProcess.ApplicationIcon = Me.Icon.ToBitmap
             End Try
-            winpricess.ApplicationID = prog.Id
-            winpricess = StripIE(winpricess)
+            winProcess.ApplicationID = prog.Id
+            winProcess = StripIE(winProcess)
             If prog.ProcessName = "Kds" Then
                 ' For "Kds" processes the handle may be replaced by the one CheckQSR returns.
-                winpricess.ApplicationHandle = CheckQSR(prog.MainWindowHandle)
+                winProcess.ApplicationHandle = CheckQSR(prog.MainWindowHandle)
             End If
-            CurPrograms.Add(winpricess)
+            CurPrograms.Add(winProcess)
 Skip:
             prog.Dispose()
         Next
