@@ -31,8 +31,8 @@ Friend Module Startup
 
 			GUIThread()
 		Else
-			Dim processs() As System.Diagnostics.Process = System.Diagnostics.Process.GetProcesses
-			For Each process As System.Diagnostics.Process In processs
+			Dim processes() As System.Diagnostics.Process = System.Diagnostics.Process.GetProcesses
+			For Each process As System.Diagnostics.Process In processes
 				Try
 					If (System.IO.Path.GetFileName(process.MainModule.FileName).ToLower = SystemFileName.ToLower) Then
 						Exit Sub
