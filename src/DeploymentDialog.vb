@@ -43,8 +43,6 @@ Public Class DeploymentDialog
 
     Private Sub btBrowse_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btBrowse.Click
         Dim fBrowse As New FolderBrowserDialog
-        Dim ParentFolder As String = "./"
-        Dim CurrentFolder As String = ""
 
         fBrowse.SelectedPath = "./"
         fBrowse.Description = "Please select a deployment path."
