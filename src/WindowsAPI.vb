@@ -77,7 +77,7 @@ Public Class WindowsAPI
 
 
         'Odd.exe is a .Net Process, which means the Window Form is a .NET Form (WindowsForms10.Window.0.app.0.fdb5335_r6_ad1)
-        'We need to identofy this Window Class, and use that class handle to filter windowTitle further.  Otherwise, all 
+        'We need to identify this Window Class, and use that class handle to filter windowTitle further.  Otherwise, all 
         'applications that use .NET will show the Parent Class Handle first (Window.0.app.0.fdb5335_r6_ad1), 
         'and our results will be messed up.
 
@@ -110,10 +110,10 @@ Public Class WindowsAPI
 
 
         '---Icon Constants
-        Const SHGFI_ICON As Integer = &H100 Or &H100
-        Const SHGFI_SMALLICON As Integer = &H1 Or &H1
-        Const SHGFI_LARGEICON As Integer = &H0 Or &H0
-        Const SHGFI_USEFILEATTRIBUTES As Integer = &H10 Or &H10
+        Const SHGFI_ICON As Integer = &H100
+        Const SHGFI_SMALLICON As Integer = &H1
+        Const SHGFI_LARGEICON As Integer = &H0
+        Const SHGFI_USEFILEATTRIBUTES As Integer = &H10
         ''' <summary>
         ''' BITSPIXEL and PLANES are GetDeviceCaps indexes, not colour values.
         ''' </summary>
@@ -547,11 +547,11 @@ Public Class WindowsAPI
         Private m_sPath As String
 
         Public Sub New(ByVal linkPath As String)
-            Dim iid As Guid = New Guid("00021401-0000-0000-C000-000000000046")
+            Dim clsid As Guid = New Guid("00021401-0000-0000-C000-000000000046")
 
             ' This creates the shell link COM object from its CLSID. The cast to IShellLinkA
             ' asks that object for the interface.
-            Dim t As Type = Type.GetTypeFromCLSID(iid)
+            Dim t As Type = Type.GetTypeFromCLSID(clsid)
             m_Link = CType(Activator.CreateInstance(t), IShellLinkA)
             m_sPath = linkPath
 
