@@ -122,8 +122,8 @@ Public Class MainGUI
             ' Count-1 map only to programs.
             menu.Add(New MenuForm.ItemData("-", Nothing, "", Nothing))
             menu.Add(New MenuForm.ItemData("CyvoFen Recipe Viewer – Sidebar", PictureBox1.Image, "Logo", Nothing))
-            Dim i As MenuForm.ItemData = menu("Logo")
-            i.Item.Enabled = False
+            Dim logo As MenuForm.ItemData = menu("Logo")
+            logo.Item.Enabled = False
             ' This runs before menu.Width and menu.Height are read to place the menu below.
             menu.UpdateLayout()
             ' The menu opens beside the button, away from the screen edge. Right corners shift it
